@@ -26,7 +26,7 @@ Public Module Globale
   ''' <summary>
   ''' Root of the system directory, for example "C:\" when that directory is "C:\Windows\system32".
   ''' </summary>
-  Public gsys__GiSystemDrive As String = System.IO.Path.GetPathRoot(Environment.SystemDirectory)
+  Public gsys__GiSystemDrive As String = System.IO.Path.GetPathRoot(Environment.SystemDirectory & k__dsp)
   Public gsys__GiSystemDir As String = k__dsp
   ''' <summary>
   ''' Removes the separator from the root, so "C:\" becomes "C:".

@@ -1,4 +1,4 @@
-Imports SocketTools = SocketTools.FtpClient
+Imports SocketTools = SocketToolsStub.FtpClient
 
 ''' <summary>
 ''' Wraps one SocketTools FtpClient. Callers set IniFilePath, call InitFtp, then LoginAsincrono, run
@@ -774,8 +774,8 @@ Public Class OOftp
 
                 End If
 
-                WriteLog("Dir Remota n " & c.ToString & ": " & m_FileRemoto)
-                WriteLog("Dir Locale n " & c.ToString & ": " & m_FileLocale)
+                WriteLog("Dir Remota n " & c.ToString & ": " & m_DirRemota)
+                WriteLog("Dir Locale n " & c.ToString & ": " & m_DirLocale)
 
                 Call CopiaDirectoryDalServer()
 
@@ -889,8 +889,8 @@ Public Class OOftp
 
                 Try
                     WriteLog("Dir Remota assente, provo a crearla")
-                    WriteLog("Dir Remota n " & c.ToString & ": " & m_FileRemoto)
-                    WriteLog("Dir Locale n " & c.ToString & ": " & m_FileLocale)
+                    WriteLog("Dir Remota n " & c.ToString & ": " & m_DirRemota)
+                    WriteLog("Dir Locale n " & c.ToString & ": " & m_DirLocale)
 
                     ' The folder is created with the unresolved path. Its files are uploaded only
                     ' when MakeDirectory returns True; otherwise the subfolder is skipped.
@@ -949,10 +949,12 @@ Public Class OOftp
 
             ' Every command reply sets the bar to full.
             m_ProgressBar.Value = k__MaxPbarValue
-            With frmShow
-                .Activate()
-                .Refresh()
-            End With
+            If frmShow IsNot Nothing Then
+                With frmShow
+                    .Activate()
+                    .Refresh()
+                End With
+            End If
 
             System.Windows.Forms.Application.DoEvents()
 
