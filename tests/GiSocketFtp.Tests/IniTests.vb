@@ -56,8 +56,8 @@ Public Class IniTests
   End Sub
 
   <Fact>
-  Public Sub IPserver_replaces_NomeServer()
-    Assert.True(m_Server.Connected("gftp_NomeServer=no-such-host.invalid", "gftp_IPserver=localhost").Logout())
+  Public Sub IPserver_in_any_case_replaces_NomeServer()
+    Assert.True(m_Server.Connected("gftp_NomeServer=no-such-host.invalid", " GFTP_IPSERVER = localhost").Logout())
     Assert.Contains("NomeComputer..: localhost", FtpServer.LogText())
   End Sub
 

@@ -125,6 +125,7 @@ Public Class TransferTests
     v_Ftp.ElencoDirs = {"s1", ""}
     Assert.True(v_Ftp.CopiaDirectoryRicorsivaSulServer())
     v_Ftp.Logout()
+    Assert.Contains("Dir Remota n 0: /rec_up/s1", FtpServer.LogText())
 
     Assert.Equal({"r.txt"}, Names(Path.Combine(m_Server.Root, "rec_up")))
     Assert.Equal({"s1.txt"}, Names(Path.Combine(m_Server.Root, "rec_up", "s1")))
@@ -142,6 +143,7 @@ Public Class TransferTests
     v_Ftp.ElencoDirs = {"s1", ""}
     Assert.True(v_Ftp.CopiaDirectoryRicorsivaDalServer())
     v_Ftp.Logout()
+    Assert.Contains("Dir Remota n 0: /rec_down/s1", FtpServer.LogText())
 
     Assert.Equal({"r.txt"}, Names(v_Local))
     Assert.Equal({"s1.txt"}, Names(Path.Combine(v_Local, "s1")))
