@@ -110,7 +110,7 @@ Public Class FtpClient
             m_Client.Config.ReadTimeout = p_Timeout * 1000
         End If
         If (p_Options And FtpOptions.ftpOptionFirewall) <> 0 Then
-            m_Client.Config.DataConnectionType = FluentFTP.FtpDataConnectionType.PASVUSE
+            m_Client.Config.DataConnectionType = FluentFTP.FtpDataConnectionType.PASVEX
         ElseIf (p_Options And FtpOptions.ftpOptionPassive) <> 0 Then
             m_Client.Config.DataConnectionType = FluentFTP.FtpDataConnectionType.PASV
         Else

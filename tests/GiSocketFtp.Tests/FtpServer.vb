@@ -10,35 +10,47 @@ Public Class FtpServer
 
   Public ReadOnly Root As String = Path.Combine(Path.GetTempPath(), "gisftp_" & Guid.NewGuid.ToString("N"))
   Public ReadOnly Port As Integer
+  ''' <summary>
+  ''' A second server on Root that, like one behind a NAT router, names 127.0.0.2 in its PASV
+  ''' replies, where nothing listens.
+  ''' </summary>
+  Public ReadOnly NatPort As Integer
   Private ReadOnly m_Commands As New Text.StringBuilder
-  Private ReadOnly m_Server As Process
+  Private ReadOnly m_Servers As New List(Of Process)
 
   Public Sub New()
     Directory.CreateDirectory(Root)
+    Port = Start("")
+    NatPort = Start("-n 127.0.0.2")
+  End Sub
+
+  Private Function Start(ByVal p_Options As String) As Integer
     Dim v_Listener As New Net.Sockets.TcpListener(Net.IPAddress.Loopback, 0)
     v_Listener.Start()
-    Port = CType(v_Listener.LocalEndpoint, Net.IPEndPoint).Port
+    Dim v_Port As Integer = CType(v_Listener.LocalEndpoint, Net.IPEndPoint).Port
     v_Listener.Stop()
 
-    m_Server = New Process With {.StartInfo = New ProcessStartInfo("/usr/bin/python3",
-      $"-m pyftpdlib -D -i localhost -p {Port} -w -d {Root} -u tester -P secret") With {.UseShellExecute = False, .RedirectStandardError = True}}
-    AddHandler m_Server.ErrorDataReceived, Sub(s, e)
+    Dim v_Server As New Process With {.StartInfo = New ProcessStartInfo("/usr/bin/python3",
+      $"-m pyftpdlib -D -i localhost -p {v_Port} -w -d {Root} -u tester -P secret {p_Options}") With {.UseShellExecute = False, .RedirectStandardError = True}}
+    AddHandler v_Server.ErrorDataReceived, Sub(s, e)
                                              SyncLock m_Commands
                                                m_Commands.AppendLine(e.Data)
                                              End SyncLock
                                            End Sub
-    m_Server.Start()
-    m_Server.BeginErrorReadLine()
+    v_Server.Start()
+    v_Server.BeginErrorReadLine()
+    m_Servers.Add(v_Server)
     For v_Try As Integer = 1 To 100
       Try
-        Using New Net.Sockets.TcpClient("localhost", Port)
+        Using New Net.Sockets.TcpClient("localhost", v_Port)
         End Using
         Exit For
       Catch ex As Net.Sockets.SocketException
         Threading.Thread.Sleep(100)
       End Try
     Next
-  End Sub
+    Return v_Port
+  End Function
 
   ''' <summary>
   ''' The commands that the server has received so far.
@@ -113,7 +125,7 @@ Public Class FtpServer
   End Function
 
   Public Sub Dispose() Implements IDisposable.Dispose
-    m_Server.Kill()
+    m_Servers.ForEach(Sub(p) p.Kill())
   End Sub
 
 End Class

@@ -15,12 +15,12 @@ Public Class TransferTests
   End Function
 
   <Theory>
-  <InlineData("gftp_PassiveMode=SI", "OptionPassive.: True", "<- PASV")>
-  <InlineData("gftp_PassiveMode=NO", "OptionPassive.: False", "<- PORT")>
-  <InlineData("gftp_optionNatRouter=SI", "OptionFirewall: True", "<- PASV")>
-  Public Sub Each_mode_logs_in_moves_data_and_closes(ByVal p_Entry As String, ByVal p_LogLine As String, ByVal p_DataCommand As String)
+  <InlineData("gftp_PassiveMode=SI", "OptionPassive.: True", "<- PASV", False)>
+  <InlineData("gftp_PassiveMode=NO", "OptionPassive.: False", "<- PORT", False)>
+  <InlineData("gftp_optionNatRouter=SI", "OptionFirewall: True", "<- PASV", True)>
+  Public Sub Each_mode_logs_in_moves_data_and_closes(ByVal p_Entry As String, ByVal p_LogLine As String, ByVal p_DataCommand As String, ByVal p_BehindNat As Boolean)
     Dim v_Name As String = Guid.NewGuid.ToString("N") & ".txt"
-    Dim v_Ftp As GiSocketFtp.OOftp = m_Server.Connected(p_Entry)
+    Dim v_Ftp As GiSocketFtp.OOftp = m_Server.Connected(p_Entry, "gftp_PortaRemota=" & If(p_BehindNat, m_Server.NatPort, m_Server.Port))
     Dim v_Mark As Integer = m_Server.Commands.Length
     v_Ftp.FileLocale = Path.Combine(m_Server.NewFolder(Nothing, v_Name), v_Name)
     v_Ftp.FileRemoto = "/" & v_Name
