@@ -636,6 +636,7 @@ Public Class OOftp
                                SocketTools.FtpTransferOptions.ftpOptionNone) = False Then
 
                 CST_error(e__CataLibs.Ftp)
+                Return False
 
             End If
 
@@ -892,17 +893,18 @@ Public Class OOftp
                     WriteLog("Dir Remota n " & c.ToString & ": " & m_DirRemota)
                     WriteLog("Dir Locale n " & c.ToString & ": " & m_DirLocale)
 
-                    ' The folder is created with the unresolved path. Its files are uploaded only
-                    ' when MakeDirectory returns True; otherwise the subfolder is skipped.
-                    If m_OOftp.MakeDirectory(m_DirRemota) = True Then
+                    ' MakeDirectory fails on a folder that is already there. Its files are uploaded
+                    ' either way, and CopiaDirectorySulServer ends in CST_error when the folder can
+                    ' neither be entered nor created.
+                    If m_OOftp.MakeDirectory(RisolviPath(m_DirRemota)) = True Then
                         WriteLog("Dir Remota " & m_DirRemota & " assente, CREATA!!!")
-
-                        Call CopiaDirectorySulServer()
 
                     Else
                         WriteLog("Dir Remota " & m_DirRemota & " assente, IMPOSSIBILE CREARLA!!!")
 
                     End If
+
+                    Call CopiaDirectorySulServer()
 
                 Catch ex As Exception
                     AbEnd(Nothing, GetTraceInfos(ex), ex.Message, 1)
@@ -1572,9 +1574,8 @@ Public Class OOftp
                 WriteLog("pathcompleto: false")
 
                 x_path = x_path.Replace("${GISTUDIO}", String.Empty)
-                ' String.Replace rejects an empty search string. An empty root path therefore
-                ' throws here, and control passes to the catch below.
-                x_path = x_path.Replace(xrootpath_ftphome, String.Empty)
+                ' String.Replace rejects an empty search string, so an empty root strips nothing.
+                If xrootpath_ftphome <> String.Empty Then x_path = x_path.Replace(xrootpath_ftphome, String.Empty)
 
             End If
 
@@ -1664,9 +1665,8 @@ Public Class OOftp
 
             If m_IsLocal = False Then
                 x_path = x_path.Replace("${GISTUDIO}", "/DISCO_GISTUDIO")
-                ' An empty root path throws at this Replace, as String.Replace rejects an empty
-                ' search string.
-                x_path = x_path.Replace(xrootpath, "/DISCO_GISTUDIO")
+                ' String.Replace rejects an empty search string, so an empty root maps nothing.
+                If xrootpath <> String.Empty Then x_path = x_path.Replace(xrootpath, "/DISCO_GISTUDIO")
             Else
                 'se filelocale
             End If

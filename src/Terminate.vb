@@ -4,7 +4,9 @@ Public Module Terminate
 
      Try
 
-       If gv_NoMessages = True Then
+       ' Silent mode ends a run without an error quietly; an error is still logged and its code
+       ' returned, and ShowLastMessage keeps the message box away.
+       If gv_NoMessages = True AndAlso p_Errno = 0 Then
          Environment.Exit(0)
        End If
 

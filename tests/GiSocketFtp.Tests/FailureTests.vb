@@ -47,10 +47,11 @@ Public Class FailureTests
   <InlineData("a.urtn")>
   <InlineData("a.mrtn")>
   <InlineData("webassist_1.dat")>
-  Public Sub Silent_names_end_without_a_message_and_with_code_0(ByVal p_Name As String)
+  Public Sub Silent_names_end_without_a_message_and_with_code_1(ByVal p_Name As String)
     Dim v_Run = FtpServer.RunChild(Guid.NewGuid.ToString("N"), "get", m_Server.Ini(), Path.Combine(m_Server.NewFolder(), p_Name), "/missing/" & p_Name)
-    Assert.Equal(0, v_Run.Code)
+    Assert.Equal(1, v_Run.Code)
     Assert.Equal("", v_Run.Output)
+    Assert.Contains("[>>>ERROR<<<]", v_Run.Log)
   End Sub
 
   <Fact>

@@ -44,6 +44,8 @@ Public Class TransferTests
   <InlineData("WinOS", "D:\GISPAGHE", False, "NO", "D:\GISPAGHE\a4\f.txt", "DISCO_GISTUDIO/a4/f.txt")>
   <InlineData("WinOS", "E:\Dati\GISPAGHE", False, "NO", "${GISTUDIO}\a5\f.txt", "DISCO_GISTUDIO/GISPAGHE/a5/f.txt")>
   <InlineData("WinOS", "D:\Studio", True, "NO", "C:\GiDesk\a6\f.txt", "DISCO_GIDESK/a6/f.txt")>
+  <InlineData("UnxOS", "", False, "NO", "${GISTUDIO}\a7\f.txt", "a7/f.txt")>
+  <InlineData("WinOS", "", False, "NO", "${GISTUDIO}\a8\f.txt", "DISCO_GISTUDIO/a8/f.txt")>
   Public Sub A_file_goes_up_and_down_where_RisolviPath_puts_it(ByVal p_Tipo As String, ByVal p_Root As String, ByVal p_IsLocal As Boolean,
                                                               ByVal p_PathCompleto As String, ByVal p_Remote As String, ByVal p_Landing As String)
     Dim v_Landing As String = Path.Combine(m_Server.Root, p_Landing)
@@ -116,19 +118,24 @@ Public Class TransferTests
   Public Sub A_folder_goes_up_with_its_listed_subfolders()
     Dim v_Local As String = m_Server.NewFolder(Nothing, "r.txt")
     m_Server.NewFolder("rec_up")
-    Directory.CreateDirectory(Path.Combine(v_Local, "s1"))
-    File.WriteAllText(Path.Combine(v_Local, "s1", "s1.txt"), "1")
+    m_Server.NewFolder("rec_up/s2")
+    For Each v_Sub As String In {"s1", "s2"}
+      Directory.CreateDirectory(Path.Combine(v_Local, v_Sub))
+      File.WriteAllText(Path.Combine(v_Local, v_Sub, v_Sub & ".txt"), "1")
+    Next
     Dim v_Ftp As GiSocketFtp.OOftp = m_Server.Connected()
     v_Ftp.DirLocale = v_Local
-    v_Ftp.DirRemota = "/rec_up"
+    v_Ftp.DirRemota = "${GISTUDIO}/rec_up"
     v_Ftp.FiltroFile = "*.*"
-    v_Ftp.ElencoDirs = {"s1", ""}
+    v_Ftp.ElencoDirs = {"s1", "s2", ""}
     Assert.True(v_Ftp.CopiaDirectoryRicorsivaSulServer())
     v_Ftp.Logout()
-    Assert.Contains("Dir Remota n 0: /rec_up/s1", FtpServer.LogText())
+    Assert.Contains("Dir Remota n 0: ${GISTUDIO}/rec_up/s1", FtpServer.LogText())
+    Assert.Contains("Dir Remota ${GISTUDIO}/rec_up/s1 assente, CREATA!!!", FtpServer.LogText())
 
     Assert.Equal({"r.txt"}, Names(Path.Combine(m_Server.Root, "rec_up")))
     Assert.Equal({"s1.txt"}, Names(Path.Combine(m_Server.Root, "rec_up", "s1")))
+    Assert.Equal({"s2.txt"}, Names(Path.Combine(m_Server.Root, "rec_up", "s2")))
   End Sub
 
   <Fact>
