@@ -337,9 +337,9 @@ Public Class OOftp
                 Return
             End If
 
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
             WriteLog("[REQUEST]->CloseFtp")
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
 
             If m_OOftp.IsConnected Then
                 m_OOftp.Disconnect()
@@ -374,9 +374,9 @@ Public Class OOftp
             End If
 
 
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
             WriteLog("[REQUEST]->LoginAsincrono")
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
 
             ShowUserForm()
 
@@ -466,9 +466,9 @@ Public Class OOftp
                 Return False
             End If
 
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
             WriteLog("[REQUEST]->Logout")
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
 
             '__________________________________________________
             If m_OOftp.IsConnected Then
@@ -501,9 +501,9 @@ Public Class OOftp
                 Return False
             End If
 
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
             WriteLog("[REQUEST]->CreaDirRemota")
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
 
             WriteLog("IsLocal: " & m_IsLocal.ToString)
             WriteLog("m_dirremota o pipelist: " & m_DirRemota)
@@ -561,9 +561,9 @@ Public Class OOftp
                 Return False
             End If
 
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
             WriteLog("[REQUEST]->CopiaFileSulServer")
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
 
             ShowUserForm()
 
@@ -610,9 +610,9 @@ Public Class OOftp
                 Return False
             End If
 
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
             WriteLog("[REQUEST]->CopiaFileDalServer")
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
 
             WriteLog("IsLocal: " & m_IsLocal.ToString)
 
@@ -664,9 +664,9 @@ Public Class OOftp
                 Return False
             End If
 
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
             WriteLog("[REQUEST]->CopiaDirectoryDalServer")
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
 
             WriteLog("IsLocal: " & m_IsLocal.ToString)
 
@@ -713,9 +713,9 @@ Public Class OOftp
                 Return False
             End If
 
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
             WriteLog("[REQUEST]->CopiaDirectoryRicorsivaDalServer")
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
 
             WriteLog("IsLocal: " & m_IsLocal.ToString)
 
@@ -804,9 +804,9 @@ Public Class OOftp
                 Return False
             End If
 
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
             WriteLog("[REQUEST]->CopiaDirectorySulServer")
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
 
             WriteLog("IsLocal: " & m_IsLocal.ToString)
 
@@ -852,9 +852,9 @@ Public Class OOftp
                 Return False
             End If
 
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
             WriteLog("[REQUEST]->CopiaDirectoryRicorsivaSulServer")
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
 
             WriteLog("IsLocal: " & m_IsLocal.ToString)
 
@@ -1037,7 +1037,7 @@ Public Class OOftp
     Private Function Init_Catalyst() As Boolean
 
         Try
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
             WriteLog("Licenza di sviluppo ed utilizzo riservata a Azienda Esempio")
             WriteLog("Init_Catalyst: ********")
 
@@ -1080,7 +1080,7 @@ Public Class OOftp
 
     Private Sub Free_Catalyst()
         Try
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
             WriteLog("Free_Catalyst")
 
             If m_OOftp.IsInitialized Then
@@ -1116,7 +1116,7 @@ Public Class OOftp
     Private Sub CST_getserverinfos(ByVal p_Lib As e__CataLibs)
 
         Try
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
             WriteLog("CST_getserverinfos")
 
             Dim v_lastservercode As Integer = 0
@@ -1148,7 +1148,7 @@ Public Class OOftp
     Private Sub CST_error(ByVal p_Lib As e__CataLibs)
 
         Try
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
             WriteLog("CST_error")
 
             Dim v_error As Integer = 0
@@ -1289,7 +1289,7 @@ Public Class OOftp
 
     Private Function Get_FTPini() As Boolean
         Try
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
             WriteLog("Get_FTPini")
             WriteLog("m_IniFilePath: " & m_IniFilePath)
 
@@ -1483,7 +1483,7 @@ Public Class OOftp
     Private Function RisolviPath(ByVal p_path As String) As String
 
         Try
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
             WriteLog("RisolviPath")
 
             ' Nothing is rejected here. Both branches below call String methods on p_path.
@@ -1532,7 +1532,7 @@ Public Class OOftp
         Dim usaPathCompleto As Boolean = True
 
         Try
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
             WriteLog("RisolviPath_UnxOS")
 
             WriteLog("RisolviPath (in): " & p_path)
@@ -1583,7 +1583,7 @@ Public Class OOftp
             ' prefix added.
             If m_rootpath.IndexOf("GISPAGHE") < 0 Then
                 WriteLog("(return) Pathname risolto: " & x_path)
-                WriteLog("______________________________________________________________________________________________")
+                WriteLog(k__sepline)
                 Return x_path
             End If
 
@@ -1610,7 +1610,7 @@ Public Class OOftp
 
 
             WriteLog("(return) Pathname risolto: " & x_path)
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
 
             Return x_path
 
@@ -1636,7 +1636,7 @@ Public Class OOftp
         Dim n_path As String
 
         Try
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
             WriteLog("RisolviPath_WinOS")
 
             WriteLog("RisolviPath (in): " & p_path)
@@ -1679,7 +1679,7 @@ Public Class OOftp
 
             If m_rootpath.IndexOf("GISPAGHE") < 0 Then
                 WriteLog("(return) xpath: " & x_path)
-                WriteLog("______________________________________________________________________________________________")
+                WriteLog(k__sepline)
                 Return x_path
             End If
 
@@ -1692,7 +1692,7 @@ Public Class OOftp
                 If p_path.StartsWith("$") Then
                     WriteLog("Tipo $imbolo")
                     WriteLog("(return) xpath: " & x_path)
-                    WriteLog("______________________________________________________________________________________________")
+                    WriteLog(k__sepline)
                     Return x_path
                 Else
                     WriteLog("NON Tipo $imbolo")
@@ -1700,7 +1700,7 @@ Public Class OOftp
                     x_path = x_path.Replace("/GISPAGHE/", "/")
 
                     WriteLog("(return) xpath: " & x_path)
-                    WriteLog("______________________________________________________________________________________________")
+                    WriteLog(k__sepline)
                     Return x_path
 
                 End If
@@ -1730,7 +1730,7 @@ Public Class OOftp
             End If
 
             WriteLog("(return) xpath: " & x_path)
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
 
             Return x_path
 
@@ -1752,7 +1752,7 @@ Public Class OOftp
                 Return False
             End If
 
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
             WriteLog("CopiaDirectoryDalServer_Elenco")
             WriteLog("IsLocal: " & m_IsLocal.ToString)
 
@@ -1805,7 +1805,7 @@ Public Class OOftp
                 Return False
             End If
 
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
             WriteLog("CopiaDirectoryDalServer_Filtro")
             WriteLog("IsLocal: " & m_IsLocal.ToString)
 
@@ -1846,7 +1846,7 @@ Public Class OOftp
                 m_LastErrorMsg = "OOftp NOT IsInstanceInitialized"
                 Return False
             End If
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
             WriteLog("CopiaDirectorySulServer_Filtro")
             WriteLog("IsLocal: " & m_IsLocal.ToString)
 
@@ -1887,7 +1887,7 @@ Public Class OOftp
                 Return False
             End If
 
-            WriteLog("______________________________________________________________________________________________")
+            WriteLog(k__sepline)
             WriteLog("CopiaDirectorySulServer_Elenco")
             WriteLog("IsLocal: " & m_IsLocal.ToString)
 
