@@ -301,8 +301,7 @@ Public Class OOftp
         Get
             ' Never cleared on success, so this reports the most recent failure, not necessarily
             ' the last call.
-            Dim v_Ritorno As String = m_LastErrorMsg
-            Return v_Ritorno
+            Return m_LastErrorMsg
         End Get
     End Property
 #End Region
@@ -656,8 +655,6 @@ Public Class OOftp
 #Region "DIRECTORY"
     Public Function CopiaDirectoryDalServer() As Boolean
 
-        Dim v_stato As Boolean = True
-
         Try
             If IsInstanceInitialized = False Then
                 m_LastErrorMsg = "OOftp NOT IsInstanceInitialized"
@@ -728,15 +725,6 @@ Public Class OOftp
             End With
 
             '---------------------------------------------------------------------
-            Dim vException As Boolean = False
-            Dim vHelloDialet As New Collection
-            For Each vItem As String In vHelloDialet
-                If vItem = "Hello" Then
-                    vException = True
-                    Exit For
-                End If
-            Next
-
             ' The roots are captured before the first copy because CopiaDirectoryDalServer_Filtro
             ' overwrites m_DirRemota with its resolved form. The subfolder paths below are built
             ' from the unresolved root.
@@ -796,7 +784,6 @@ Public Class OOftp
     End Function
 
     Public Function CopiaDirectorySulServer() As Boolean
-        Dim v_stato As Boolean = True
 
         Try
             If IsInstanceInitialized = False Then
@@ -867,15 +854,6 @@ Public Class OOftp
             End With
 
             '---------------------------------------------------------------------
-            Dim vException As Boolean = False
-            Dim vHelloDialet As New Collection
-            For Each vItem As String In vHelloDialet
-                If vItem = "Hello" Then
-                    vException = True
-                    Exit For
-                End If
-            Next
-
             ' Captured before the first upload, because CopiaDirectorySulServer_Filtro overwrites
             ' m_DirRemota with its resolved form.
             Dim vRootRemoteDir As String = m_DirRemota
@@ -1307,7 +1285,6 @@ Public Class OOftp
 
 
             Dim inig As New GisIniFile.GetPut
-            Dim inig_crypto As New GisCrypto.RijndaelSimple
             Dim v_EncryptedPwd, v_PasswordKey, v_salt, v_hashAlgorithm, v_InitVect As String
             Dim v_PasswordIterations, v_keySize As Integer
 
@@ -1382,8 +1359,6 @@ Public Class OOftp
 
                     m_Password = GisCrypto.RijndaelSimple.Decrypt(v_EncryptedPwd, _
                                                                   v_PasswordKey, v_salt, v_hashAlgorithm, v_PasswordIterations, v_InitVect, v_keySize)
-
-                    inig_crypto = Nothing
                 Else
                     .DefaultValue = "NoPass"
                     .EntryName = "gftp_Pwd"
@@ -1529,8 +1504,6 @@ Public Class OOftp
         Dim xrootpath_disco As String   '/home/gistudio
         Dim xrootpath_ftphome As String  'disco = fuori da home ftp, se uso un'utente 'disco' --> '/disco/home_xx' default jailed
 
-        Dim usaPathCompleto As Boolean = True
-
         Try
             WriteLog(k__sepline)
             WriteLog("RisolviPath_UnxOS")
@@ -1631,17 +1604,12 @@ Public Class OOftp
         '---------------------------------
         Dim xrootpath As String   '/home/gistudio
 
-        Dim usaPathCompleto As Boolean = True
-
-        Dim n_path As String
-
         Try
             WriteLog(k__sepline)
             WriteLog("RisolviPath_WinOS")
 
             WriteLog("RisolviPath (in): " & p_path)
 
-            n_path = p_path.Replace("\", "/")
             'Oss.: su qualsiasi sistema windows/linox --> da convertire con slash, perchè si stanno costruendo le stringhe
             'per ftp
             xrootpath = String.Empty
@@ -1649,7 +1617,7 @@ Public Class OOftp
 
             '__________________________________________________
             'path
-            x_path = n_path
+            x_path = p_path.Replace("\", "/")
 
             '__________________________________________________
             'xrootpath
