@@ -1280,7 +1280,7 @@ Public Class OOftp
 
 
             Dim v_TipoServer As String = "?"
-            Dim v_NomeServer As String = "?"
+            Dim v_PwdInChiaro As String = "?"
             Dim v_NomeServerIp As String = "?"
 
 
@@ -1336,11 +1336,10 @@ Public Class OOftp
 
                 .DefaultValue = "N"
                 .EntryName = "gftp_PwdInChiaro"
-                v_NomeServer = .GetValue
+                v_PwdInChiaro = .GetValue
 
-                ' The flag is read into v_NomeServer. "N", the default, means gftp_Pwd is stored
-                ' encrypted; any other value means plain text.
-                If v_NomeServer.ToUpper = "N" Then
+                ' "N", the default, means gftp_Pwd is encrypted; any other value means plain text.
+                If v_PwdInChiaro.ToUpper = "N" Then
 
 
                     ' These parameters must match the ones used when gftp_Pwd was encrypted.
