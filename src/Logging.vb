@@ -59,8 +59,8 @@ Public Module Logging
         m_TLogFile.WriteLine(m_Assemblies(x).GetName.Name.PadRight(42, ".") & ": " & m_Assemblies(x).GetName.Version.ToString)
       Next
 
-      m_TlogFile.WriteLine(Date.Today.ToLongDateString)
-      m_TlogFile.WriteLine(Date.Now.ToLongTimeString)
+      m_TLogFile.WriteLine(Date.Today.ToLongDateString)
+      m_TLogFile.WriteLine(Date.Now.ToLongTimeString)
       m_TLogFile.WriteLine(">>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>>")
 
       Return True
@@ -86,7 +86,7 @@ Public Module Logging
       If m_TLogFile Is Nothing Then Return True
 
       '--- Logging di chiusura stream di log    
-      m_TlogFile.Flush()
+      m_TLogFile.Flush()
       m_TLogFile.WriteLine("<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<")
       m_TLogFile.WriteLine("Chiusura LogFile GiSocketFtp: " & System.Windows.Forms.Application.ProductVersion)
       m_TLogFile.WriteLine(Date.Today.ToLongDateString)
@@ -94,7 +94,7 @@ Public Module Logging
       m_TLogFile.WriteLine("<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<<")
 
       '--- Effettua il flush dello stream
-      m_TlogFile.Flush()
+      m_TLogFile.Flush()
 
       m_TLogFile.Close()
       ' Clearing the field makes later WriteLog calls do nothing instead of writing to a closed
@@ -105,7 +105,7 @@ Public Module Logging
 
     Catch ex As Exception
       '--- Esce con errore
-      MsgBox("Possibile errore sul file: " & m_TlogFilePath, MsgBoxStyle.Critical)
+      MsgBox("Possibile errore sul file: " & m_TLogFilePath, MsgBoxStyle.Critical)
       MsgBox(ex.Message, MsgBoxStyle.Critical)
       ' Unlike the other handlers, a failure here ends the process with exit code 1.
       Environment.Exit(1)
@@ -133,7 +133,7 @@ Public Module Logging
 
     Catch ex As Exception
       '--- Errore, in scrittura 
-      MsgBox("Possibile errore sul file: " & m_TlogFilePath, MsgBoxStyle.Critical)
+      MsgBox("Possibile errore sul file: " & m_TLogFilePath, MsgBoxStyle.Critical)
       Terminate.AbEnd(Nothing, Terminate.GetTraceInfos(ex), ex.Message, 1)
     End Try
 
